@@ -1,0 +1,85 @@
+using PDFCreatorPilotLib;
+using Microsoft.VisualBasic;
+using Microsoft.VisualBasic.CompilerServices;
+using System;
+using System.IO;
+using System.Windows.Forms;
+namespace DllModelli2014
+{
+	public partial class clsCreaModelli
+	{
+		private PDFDocument4 PDFPrincipale;
+		private string IDs;
+		private string StrTmp;
+		private string PathModelli;
+		private frmLista FrmL;
+
+		public clsCreaModelli()
+		{
+			this.PDFPrincipale = null;
+			this.IDs = "";
+			// TEMP may be unset, which leaves StrTmp null.
+			this.StrTmp = Environment.GetEnvironmentVariable("TEMP");
+			this.PathModelli = "";
+			this.FrmL = new frmLista();
+		}
+
+		/// <summary>
+		/// Returns true only if all ten annex templates exist in Pathm. Checks run in a fixed order
+		/// and stop at the first missing file, so the result says nothing about which one is
+		/// absent.
+		/// </summary>
+		private bool ControllaEsistenzaModelli(string Pathm)
+		{
+			bool result = File.Exists(Pathm + "\\AllegatoI.pdf");
+			bool flag = !result;
+			if (!flag)
+			{
+				result = File.Exists(Pathm + "\\AllegatoII.pdf");
+				flag = !result;
+				if (!flag)
+				{
+					result = File.Exists(Pathm + "\\AllegatoIII.pdf");
+					flag = !result;
+					if (!flag)
+					{
+						// The IV and V templates carry suffixed file names, so plain Roman-numeral
+						// names for these two will not match.
+						result = File.Exists(Pathm + "\\AllegatoIV-23febb.pdf");
+						flag = !result;
+						if (!flag)
+						{
+							result = File.Exists(Pathm + "\\AllegatoV_1marzo.pdf");
+							flag = !result;
+							if (!flag)
+							{
+								result = File.Exists(Pathm + "\\AllegatoVI.pdf");
+								flag = !result;
+								if (!flag)
+								{
+									result = File.Exists(Pathm + "\\AllegatoVII.pdf");
+									flag = !result;
+									if (!flag)
+									{
+										result = File.Exists(Pathm + "\\AllegatoVIII.pdf");
+										flag = !result;
+										if (!flag)
+										{
+											result = File.Exists(Pathm + "\\AllegatoIX.pdf");
+											flag = !result;
+											if (!flag)
+											{
+												result = File.Exists(Pathm + "\\AllegatoX.pdf");
+											}
+										}
+									}
+								}
+							}
+						}
+					}
+				}
+			}
+			return result;
+		}
+	}
+}
