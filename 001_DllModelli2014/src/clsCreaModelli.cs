@@ -25,6 +25,20 @@ namespace DllModelli2014
 		}
 
 		/// <summary>
+		/// Keeps Pathm as the templates folder when all ten annex templates are there, and
+		/// returns the check's result.
+		/// </summary>
+		public bool ImpostaPathModelli(string Pathm)
+		{
+			bool result = this.ControllaEsistenzaModelli(Pathm);
+			if (result)
+			{
+				this.PathModelli = Pathm;
+			}
+			return result;
+		}
+
+		/// <summary>
 		/// Returns true only if all ten annex templates exist in Pathm. Checks run in a fixed order
 		/// and stop at the first missing file, so the result says nothing about which one is
 		/// absent.
