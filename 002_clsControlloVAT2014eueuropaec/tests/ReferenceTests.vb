@@ -1,8 +1,3 @@
-Imports System.Reflection
-Imports System.Xml.Serialization
-Imports clsControlloVAT2014.eu.europa.ec
-Imports Xunit
-
 Public Class ReferenceTests
 
     Private Const TIPI As String = "urn:ec.europa.eu:taxud:vies:services:checkVat:types"

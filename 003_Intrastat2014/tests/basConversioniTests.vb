@@ -1,5 +1,3 @@
-Imports Xunit
-
 ' The program keeps its settings for the current user: these tests point them at their own
 ' databases and delete them at the end.
 Public Class basConversioniTests
