@@ -104,55 +104,55 @@ Errore:
                         Connessione.ConnectionString = Connessione2012
                         Connessione.CursorLocation = ADODB.CursorLocationEnum.adUseServer
                         Connessione.Open()
+                        Try
+                            RsIn.Open("SELECT * FROM Anagrafiche", Connessione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+                            While RsIn.EOF = False
+                                RsOut.AddNew()
+                                RsOut.Fields("CodiceAna").Value = RsIn.Fields("CodiceAna").Value
+                                RsOut.Fields("RagioneSociale").Value = RsIn.Fields("RagioneSociale").Value
+                                RsOut.Fields("Nome").Value = RsIn.Fields("Nome").Value
+                                RsOut.Fields("CodiceFiscale").Value = RsIn.Fields("CodiceFiscale").Value
+                                RsOut.Fields("PartitaIVASigla").Value = RsIn.Fields("PartitaIVASigla").Value
+                                RsOut.Fields("PartitaIVA").Value = RsIn.Fields("PartitaIVA").Value
 
+                                RsOut.Fields("Persona").Value = RsIn.Fields("Persona").Value
+                                RsOut.Fields("Comune").Value = RsIn.Fields("Comune").Value
+                                RsOut.Fields("Provincia").Value = RsIn.Fields("Provincia").Value
+                                RsOut.Fields("Sesso").Value = RsIn.Fields("Sesso").Value
+                                RsOut.Fields("ComuneNascita").Value = RsIn.Fields("ComuneNascita").Value
+                                RsOut.Fields("ProvinciaNascita").Value = RsIn.Fields("ProvinciaNascita").Value
+                                RsOut.Fields("DataNascita").Value = RsIn.Fields("DataNascita").Value
+                                RsOut.Fields("DelegatoRagioneSociale").Value = RsIn.Fields("DelegatoRagioneSociale").Value
+                                RsOut.Fields("DelegatoPartitaIVASigla").Value = RsIn.Fields("DelegatoPartitaIVASigla").Value
+                                RsOut.Fields("DelegatoPartitaIVA").Value = RsIn.Fields("DelegatoPartitaIVA").Value
+                                RsOut.Fields("CodiceUA").Value = RsIn.Fields("CodiceUA").Value
+                                RsOut.Fields("SezioneDoganale").Value = RsIn.Fields("SezioneDoganale").Value
+                                RsOut.Fields("ProgressivoSede").Value = RsIn.Fields("ProgressivoSede").Value
 
-                        RsIn.Open("SELECT * FROM Anagrafiche", Connessione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
-                        While RsIn.EOF = False
-                            RsOut.AddNew()
-                            RsOut.Fields("CodiceAna").Value = RsIn.Fields("CodiceAna").Value
-                            RsOut.Fields("RagioneSociale").Value = RsIn.Fields("RagioneSociale").Value
-                            RsOut.Fields("Nome").Value = RsIn.Fields("Nome").Value
-                            RsOut.Fields("CodiceFiscale").Value = RsIn.Fields("CodiceFiscale").Value
-                            RsOut.Fields("PartitaIVASigla").Value = RsIn.Fields("PartitaIVASigla").Value
-                            RsOut.Fields("PartitaIVA").Value = RsIn.Fields("PartitaIVA").Value
+                                RsOut.Update()
+                                RsIn.MoveNext()
+                            End While
+                            RsIn.Close()
 
-                            RsOut.Fields("Persona").Value = RsIn.Fields("Persona").Value
-                            RsOut.Fields("Comune").Value = RsIn.Fields("Comune").Value
-                            RsOut.Fields("Provincia").Value = RsIn.Fields("Provincia").Value
-                            RsOut.Fields("Sesso").Value = RsIn.Fields("Sesso").Value
-                            RsOut.Fields("ComuneNascita").Value = RsIn.Fields("ComuneNascita").Value
-                            RsOut.Fields("ProvinciaNascita").Value = RsIn.Fields("ProvinciaNascita").Value
-                            RsOut.Fields("DataNascita").Value = RsIn.Fields("DataNascita").Value
-                            RsOut.Fields("DelegatoRagioneSociale").Value = RsIn.Fields("DelegatoRagioneSociale").Value
-                            RsOut.Fields("DelegatoPartitaIVASigla").Value = RsIn.Fields("DelegatoPartitaIVASigla").Value
-                            RsOut.Fields("DelegatoPartitaIVA").Value = RsIn.Fields("DelegatoPartitaIVA").Value
-                            RsOut.Fields("CodiceUA").Value = RsIn.Fields("CodiceUA").Value
-                            RsOut.Fields("SezioneDoganale").Value = RsIn.Fields("SezioneDoganale").Value
-                            RsOut.Fields("ProgressivoSede").Value = RsIn.Fields("ProgressivoSede").Value
-
-                            RsOut.Update()
-                            RsIn.MoveNext()
-                        End While
-                        RsIn.Close()
-
-                        RsIn.Open("SELECT * FROM ANA_CLI_FOR", Connessione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
-                        While RsIn.EOF = False
-                            ' A counterparty is copied only when no row with the same CODICESTATO
-                            ' and CODICEIVA exists. Appending "" turns Null into an empty string,
-                            ' and doubling the quotes keeps names like D'Amico valid in the SQL.
-                            RsOut2.Open("SELECT * FROM ANA_CLI_FOR WHERE CODICESTATO='" & Replace(RsIn.Fields("CODICESTATO").Value & "", "'", "''") & "' AND CODICEIVA='" & Replace(RsIn.Fields("CODICEIVA").Value & "", "'", "''") & "'", Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
-                            If RsOut2.EOF = True Then
-                                RsOut2.AddNew()
-                                RsOut2.Fields("CODICESTATO").Value = RsIn.Fields("CODICESTATO").Value
-                                RsOut2.Fields("CODICEIVA").Value = RsIn.Fields("CODICEIVA").Value
-                                RsOut2.Fields("DENOMINAZIONE").Value = RsIn.Fields("DENOMINAZIONE").Value
-                                RsOut2.Update()
-                            End If
-                            RsOut2.Close()
-                            RsIn.MoveNext()
-                        End While
-
-                        Connessione.Close()
+                            RsIn.Open("SELECT * FROM ANA_CLI_FOR", Connessione, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+                            While RsIn.EOF = False
+                                ' A counterparty is copied only when no row with the same CODICESTATO
+                                ' and CODICEIVA exists. Appending "" turns Null into an empty string,
+                                ' and doubling the quotes keeps names like D'Amico valid in the SQL.
+                                RsOut2.Open("SELECT * FROM ANA_CLI_FOR WHERE CODICESTATO='" & Replace(RsIn.Fields("CODICESTATO").Value & "", "'", "''") & "' AND CODICEIVA='" & Replace(RsIn.Fields("CODICEIVA").Value & "", "'", "''") & "'", Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockOptimistic)
+                                If RsOut2.EOF = True Then
+                                    RsOut2.AddNew()
+                                    RsOut2.Fields("CODICESTATO").Value = RsIn.Fields("CODICESTATO").Value
+                                    RsOut2.Fields("CODICEIVA").Value = RsIn.Fields("CODICEIVA").Value
+                                    RsOut2.Fields("DENOMINAZIONE").Value = RsIn.Fields("DENOMINAZIONE").Value
+                                    RsOut2.Update()
+                                End If
+                                RsOut2.Close()
+                                RsIn.MoveNext()
+                            End While
+                        Finally
+                            Connessione.Close()
+                        End Try
 
                     End If
                 End If
@@ -247,6 +247,7 @@ Errore:
             End While
             RsOut.Close()
             RsIn.Close()
+            Connessione.Close()
 
             Kill(FileName)
         End If
@@ -289,6 +290,7 @@ Errore:
 
         Try
             rs.Open("SELECT TOP 1 * FROM " & NOME & "", basModulo.Base, ADODB.CursorTypeEnum.adOpenKeyset, ADODB.LockTypeEnum.adLockReadOnly)
+            rs.Close()
 
         Catch ex As Exception
             VerificaEsistenzaTabella = False
