@@ -1,9 +1,6 @@
 using PDFCreatorPilotLib;
-using Microsoft.VisualBasic;
-using Microsoft.VisualBasic.CompilerServices;
 using System;
 using System.IO;
-using System.Windows.Forms;
 namespace DllModelli2014
 {
 	public partial class clsCreaModelli
@@ -46,42 +43,33 @@ namespace DllModelli2014
 		private bool ControllaEsistenzaModelli(string Pathm)
 		{
 			bool result = File.Exists(Pathm + "\\AllegatoI.pdf");
-			bool flag = !result;
-			if (!flag)
+			if (result)
 			{
 				result = File.Exists(Pathm + "\\AllegatoII.pdf");
-				flag = !result;
-				if (!flag)
+				if (result)
 				{
 					result = File.Exists(Pathm + "\\AllegatoIII.pdf");
-					flag = !result;
-					if (!flag)
+					if (result)
 					{
 						// The IV and V templates carry suffixed file names, so plain Roman-numeral
 						// names for these two will not match.
 						result = File.Exists(Pathm + "\\AllegatoIV-23febb.pdf");
-						flag = !result;
-						if (!flag)
+						if (result)
 						{
 							result = File.Exists(Pathm + "\\AllegatoV_1marzo.pdf");
-							flag = !result;
-							if (!flag)
+							if (result)
 							{
 								result = File.Exists(Pathm + "\\AllegatoVI.pdf");
-								flag = !result;
-								if (!flag)
+								if (result)
 								{
 									result = File.Exists(Pathm + "\\AllegatoVII.pdf");
-									flag = !result;
-									if (!flag)
+									if (result)
 									{
 										result = File.Exists(Pathm + "\\AllegatoVIII.pdf");
-										flag = !result;
-										if (!flag)
+										if (result)
 										{
 											result = File.Exists(Pathm + "\\AllegatoIX.pdf");
-											flag = !result;
-											if (!flag)
+											if (result)
 											{
 												result = File.Exists(Pathm + "\\AllegatoX.pdf");
 											}
