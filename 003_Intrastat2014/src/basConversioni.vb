@@ -80,8 +80,7 @@ Errore:
 
     Private Sub ConvertiDaIntrastat2013()
         Dim Connessione As ADODB.Connection
-        Dim Connessione2011 As String = ""
-        Dim Connessione2012 As String = ""
+        Dim Connessione2013 As String = ""
 
         Connessione = New ADODB.Connection
 
@@ -97,11 +96,10 @@ Errore:
             ' Only an empty Anagrafiche is filled, so existing records are never duplicated or
             ' overwritten.
             If RsOut.EOF = True Then
-                Connessione2011 = GetSetting("Intrastat2013", "Costanti", "Connessione", "")
-                If Trim(Connessione2011) <> "" Then
-                    If IO.File.Exists(Connessione2011) = True Then
-                        Connessione2012 = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Connessione2011 & ";Mode=ReadWrite|Share Deny None;Persist Security Info=False;Jet OLEDB:Database Password=YOUR_DATABASE_PASSWORD;"
-                        Connessione.ConnectionString = Connessione2012
+                Connessione2013 = GetSetting("Intrastat2013", "Costanti", "Connessione", "")
+                If Trim(Connessione2013) <> "" Then
+                    If IO.File.Exists(Connessione2013) = True Then
+                        Connessione.ConnectionString = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & Connessione2013 & ";Mode=ReadWrite|Share Deny None;Persist Security Info=False;Jet OLEDB:Database Password=YOUR_DATABASE_PASSWORD;"
                         Connessione.CursorLocation = ADODB.CursorLocationEnum.adUseServer
                         Connessione.Open()
                         Try
